@@ -94,9 +94,10 @@ Public Class Form1
             psi.Verb = "runas"
             psi.CreateNoWindow = True
             psi.WindowStyle = ProcessWindowStyle.Hidden
-            Dim p As Process = Process.Start(psi)
-            ' Blocks the UI thread until both gpupdate runs finish.
-            p.WaitForExit()
+            Using p As Process = Process.Start(psi)
+                ' Blocks the UI thread until both gpupdate runs finish.
+                p.WaitForExit()
+            End Using
         Catch
             ' Continuar; el refresh es opcional (pero ayuda a aplicar cambios)
         End Try
