@@ -104,8 +104,8 @@ Public Class Form1
 
         ' Intento extra y silencioso de refresco de política en explorer
         Dim res As IntPtr = IntPtr.Zero
-        ' 0xFFFF = HWND_BROADCAST, 0x1A = WM_SETTINGCHANGE, SMTO_ABORTIFHUNG = 0x2
-        Native.SendMessageTimeout(New IntPtr(&HFFFF), &H1A, IntPtr.Zero, "Policy", &H2, 2000, res)
+        ' SMTO_ABORTIFHUNG = 0x2
+        Native.SendMessageTimeout(New IntPtr(Native.HWND_BROADCAST), Native.WM_SETTINGCHANGE, IntPtr.Zero, "Policy", &H2, 2000, res)
     End Sub
 
     ''' <summary>
