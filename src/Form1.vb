@@ -113,8 +113,7 @@ Public Class Form1
     ''' the user whose policy is read and written here.
     ''' </summary>
     Private Function HKU_BASE_FOR_CURRENT() As String
-        Dim sid As String = GetCurrentSid()
-        Return sid & "\SOFTWARE\Policies\Microsoft\Windows\RemovableStorageDevices"
+        Return GetCurrentSid() & "\SOFTWARE\Policies\Microsoft\Windows\RemovableStorageDevices"
     End Function
 
     Private Function GetStatusText() As String
