@@ -21,7 +21,7 @@ Public Class Form1
 
     Private Sub EnsureKeyExists(ByVal hive As RegistryHive, ByVal subKeyPath As String)
         Using baseKey As RegistryKey = OpenBase(hive)
-            Using sub0 As RegistryKey = baseKey.CreateSubKey(subKeyPath)
+            Using subKey As RegistryKey = baseKey.CreateSubKey(subKeyPath)
             End Using
         End Using
     End Sub
@@ -34,7 +34,7 @@ Public Class Form1
     Private Sub WriteDword(ByVal hive As RegistryHive, ByVal subKeyPath As String, ByVal valueName As String, ByVal value As Integer)
         Using baseKey As RegistryKey = OpenBase(hive)
             ' Crear/abrir la subclave completa (con posible GUID)
-            Using sub0 As RegistryKey = baseKey.CreateSubKey(subKeyPath)
+            Using subKey As RegistryKey = baseKey.CreateSubKey(subKeyPath)
             End Using
             ' Abrir en lectura/escritura para setear
             Using key As RegistryKey = baseKey.OpenSubKey(subKeyPath, True)
